@@ -118,7 +118,7 @@ Public Class ThumbImage
                         e.Graphics.FillRectangle(linGrBrush, rect2)
                     End If
 
-                ElseIf m_Thumnail.ThumbHighLightMode = NetThumbnail.HighliteModeEnum.BackGroundOnly Then
+                ElseIf m_Thumnail.ThumbHighLightMode = NetThumbnail.HighliteModeEnum.ForeGroundOnly Then
                     If m_MouseOver Then
                         Dim rect As New Rectangle(0, 0, Me.Width, Me.Height)
 

@@ -23,6 +23,7 @@ Public NotInheritable Class License
     Private Const PosStrYear1 As Integer = 14
     Private Const PosStrYear2 As Integer = 18
     Private Const PosStrCheck As Integer = 24
+    Private Const CodeTable As String = "0123456789ABCDEFGHIJKLMNOPQRSTUVWXYZ"
     Private Shared m_LicenseName As String = ""
     Private Shared m_LicenseUser As String = ""
     Private Shared m_LicenseKey As String = ""

@@ -116,7 +116,7 @@ Public Class ThumbImage
                         e.Graphics.FillRectangle(oBrush, oRectangle)
 
                     End If
-                ElseIf (m_Thumnail.ThumbHighLightMode = NetThumbnail.HighliteModeEnum.BackGroundOnly) Then
+                ElseIf (m_Thumnail.ThumbHighLightMode = NetThumbnail.HighliteModeEnum.ForeGroundOnly) Then
                     If (m_MouseOver = True) Then
                         Dim oRectangle As Rectangle = New Rectangle(0, 0, Me.Width, Me.Height)
 
