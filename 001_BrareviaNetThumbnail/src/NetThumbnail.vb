@@ -426,6 +426,10 @@ Imports Resources2
                 ImageIndex = .Index
                 Dim newAuxIndex As Integer = CInt(Me.Controls.Count - 1)
                 .Index = -1
+                ' The thumbnails after the removed one slide down a slot, so they are renumbered.
+                For iPos As Integer = ImageIndex To newAuxIndex
+                    CType(Me.Controls(iPos), ThumbImage).Index = iPos
+                Next
                 If newAuxIndex > 0 Then
                     If (ImageIndex >= 0) AndAlso (ImageIndex <= newAuxIndex) Then
                         Me.m_SelectedThumbImage = TryCast(Me.Controls(ImageIndex), ThumbImage)
@@ -438,6 +442,8 @@ Imports Resources2
             End With
 
             RaiseEvent ImageRemoved(Me, TryCast(e.Control, ThumbImage))
+            ' The thumbnail was made by this control and is of no further use once out of it.
+            e.Control.Dispose()
         End If
     End Sub
 

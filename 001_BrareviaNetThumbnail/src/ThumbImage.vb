@@ -96,7 +96,9 @@ Public Class ThumbImage
                 ' The 2-pixel pen is centred on the outline, so insetting by 1 keeps the whole
                 ' selection border inside the control.
                 oRect = New Rectangle(1, 1, Me.Width - 2, Me.Height - 2)
-                e.Graphics.DrawRectangle(New Pen(m_Thumnail.ThumbSelectedColor, 2), oRect)
+                Using oPen As New Pen(m_Thumnail.ThumbSelectedColor, 2)
+                    e.Graphics.DrawRectangle(oPen, oRect)
+                End Using
             Else
                 ' Anything drawn here lands on top of the image. In this mode the tint covers the
                 ' picture, while background modes tint it in OnPaintBackground, beneath the image.
@@ -112,33 +114,42 @@ Public Class ThumbImage
 
                         ' Only the RGB of the highlight color is used. Alpha is forced to 100 so
                         ' the image stays visible through the tint.
-                        e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(100, m_Thumnail.ThumbHighlightColor.R, m_Thumnail.ThumbHighlightColor.G, m_Thumnail.ThumbHighlightColor.B)), rect)
+                        Using oSolidBrush As New SolidBrush(Color.FromArgb(100, m_Thumnail.ThumbHighlightColor.R, m_Thumnail.ThumbHighlightColor.G, m_Thumnail.ThumbHighlightColor.B))
+                            e.Graphics.FillRectangle(oSolidBrush, rect)
+                        End Using
 
                         Dim linGrBrush As New Drawing2D.LinearGradientBrush(rect2, Color.FromArgb(180, 255, 255, 255), Color.FromArgb(80, 255, 255, 255), Drawing2D.LinearGradientMode.Vertical)
                         e.Graphics.FillRectangle(linGrBrush, rect2)
+                        linGrBrush.Dispose()
                     End If
 
                 ElseIf m_Thumnail.ThumbHighLightMode = NetThumbnail.HighliteModeEnum.ForeGroundOnly Then
                     If m_MouseOver Then
                         Dim rect As New Rectangle(0, 0, Me.Width, Me.Height)
 
-                        e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(100, m_Thumnail.ThumbHighlightColor.R, m_Thumnail.ThumbHighlightColor.G, m_Thumnail.ThumbHighlightColor.B)), rect)
+                        Using oSolidBrush As New SolidBrush(Color.FromArgb(100, m_Thumnail.ThumbHighlightColor.R, m_Thumnail.ThumbHighlightColor.G, m_Thumnail.ThumbHighlightColor.B))
+                            e.Graphics.FillRectangle(oSolidBrush, rect)
+                        End Using
                     End If
                 ElseIf m_Thumnail.ThumbHighLightMode = NetThumbnail.HighliteModeEnum.GlassOnly Then
                     If m_MouseOver Then
                         Dim rect2 As New Rectangle(0, 0, Me.Width, CInt(Me.Height * 2.5))
                         Dim linGrBrush As New Drawing2D.LinearGradientBrush(rect2, Color.FromArgb(180, 255, 255, 255), Color.FromArgb(80, 255, 255, 255), Drawing2D.LinearGradientMode.Vertical)
                         e.Graphics.FillRectangle(linGrBrush, rect2)
+                        linGrBrush.Dispose()
                     End If
                 ElseIf m_Thumnail.ThumbHighLightMode = NetThumbnail.HighliteModeEnum.GlassAndBackGround Then
                     If m_MouseOver Then
                         Dim rect2 As New Rectangle(0, 0, Me.Width, CInt(Me.Height * 2.5))
                         Dim linGrBrush As New Drawing2D.LinearGradientBrush(rect2, Color.FromArgb(180, 255, 255, 255), Color.FromArgb(80, 255, 255, 255), Drawing2D.LinearGradientMode.Vertical)
                         e.Graphics.FillRectangle(linGrBrush, rect2)
+                        linGrBrush.Dispose()
                     End If
                 End If
                 oRect = New Rectangle(0, 0, Me.Width - 2, Me.Height - 2)
-                e.Graphics.DrawRectangle(New Pen(m_Thumnail.ThumbBorderColor, 1), oRect)
+                Using oPen As New Pen(m_Thumnail.ThumbBorderColor, 1)
+                    e.Graphics.DrawRectangle(oPen, oRect)
+                End Using
             End If
         End If
     End Sub
@@ -156,14 +167,18 @@ Public Class ThumbImage
                     If m_MouseOver Then
                         Dim rect As New Rectangle(0, 0, Me.Width, Me.Height)
 
-                        e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(100, m_Thumnail.ThumbHighlightColor.R, m_Thumnail.ThumbHighlightColor.G, m_Thumnail.ThumbHighlightColor.B)), rect)
+                        Using oSolidBrush As New SolidBrush(Color.FromArgb(100, m_Thumnail.ThumbHighlightColor.R, m_Thumnail.ThumbHighlightColor.G, m_Thumnail.ThumbHighlightColor.B))
+                            e.Graphics.FillRectangle(oSolidBrush, rect)
+                        End Using
                     End If
 
                 ElseIf m_Thumnail.ThumbHighLightMode = NetThumbnail.HighliteModeEnum.BackGroundOnly Then
                     If m_MouseOver Then
                         Dim rect As New Rectangle(0, 0, Me.Width, Me.Height)
 
-                        e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(100, m_Thumnail.ThumbHighlightColor.R, m_Thumnail.ThumbHighlightColor.G, m_Thumnail.ThumbHighlightColor.B)), rect)
+                        Using oSolidBrush As New SolidBrush(Color.FromArgb(100, m_Thumnail.ThumbHighlightColor.R, m_Thumnail.ThumbHighlightColor.G, m_Thumnail.ThumbHighlightColor.B))
+                            e.Graphics.FillRectangle(oSolidBrush, rect)
+                        End Using
                     End If
                 End If
             End If

@@ -184,9 +184,12 @@ Imports System.IO
             ' the end.
             iIndex = oThumbImage.Index
             iLastIndex = Me.Controls.Count - 1
-            ' Marks the detached thumb as no longer belonging to the panel. The remaining thumbs
-            ' keep their Index values.
+            ' Marks the detached thumb as no longer belonging to the panel. The thumbs after it
+            ' slide down a slot, so they are renumbered.
             oThumbImage.Index = -1
+            For iPos As Integer = iIndex To iLastIndex
+                DirectCast(Me.Controls.Item(iPos), ThumbImage).Index = iPos
+            Next
             ' When fewer than two thumbs remain, the selection is cleared. The field is written
             ' directly, so no ImageClick is raised on removal.
             If iLastIndex > 0 Then
@@ -199,6 +202,8 @@ Imports System.IO
                 Me.m_SelectedThumbImage = Nothing
             End If
             RaiseEvent ImageRemoved(Me, TryCast(e.Control, ThumbImage))
+            ' The thumb was made by this panel and is of no further use once out of it.
+            oThumbImage.Dispose()
         End If
     End Sub
 

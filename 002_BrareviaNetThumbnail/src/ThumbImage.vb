@@ -93,7 +93,9 @@ Public Class ThumbImage
                 ' the client area.
                 Dim oRectangle As Rectangle = New Rectangle(1, 1, Me.Width - 2, Me.Height - 2)
 
-                e.Graphics.DrawRectangle(New Pen(m_Thumnail.ThumbSelectedColor, 2.0!), oRectangle)
+                Using oPen As New Pen(m_Thumnail.ThumbSelectedColor, 2.0!)
+                    e.Graphics.DrawRectangle(oPen, oRectangle)
+                End Using
             Else
                 If (m_Thumnail.ThumbHighLightMode = NetThumbnail.HighliteModeEnum.GlassAndForeGround) Then
                     If (m_MouseOver = True) Then
@@ -110,17 +112,22 @@ Public Class ThumbImage
 
                         ' This keeps the highlight colour's RGB but forces its alpha to 100, so
                         ' the image stays visible under the tint.
-                        e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(100, m_Thumnail.ThumbHighlightColor.R, m_Thumnail.ThumbHighlightColor.G, m_Thumnail.ThumbHighlightColor.B)), oRectangle2)
+                        Using oSolidBrush As New SolidBrush(Color.FromArgb(100, m_Thumnail.ThumbHighlightColor.R, m_Thumnail.ThumbHighlightColor.G, m_Thumnail.ThumbHighlightColor.B))
+                            e.Graphics.FillRectangle(oSolidBrush, oRectangle2)
+                        End Using
 
                         oBrush = New Drawing2D.LinearGradientBrush(oRectangle, Color.FromArgb(180, 255, 255, 255), Color.FromArgb(80, 255, 255, 255), Drawing2D.LinearGradientMode.Vertical)
                         e.Graphics.FillRectangle(oBrush, oRectangle)
+                        oBrush.Dispose()
 
                     End If
                 ElseIf (m_Thumnail.ThumbHighLightMode = NetThumbnail.HighliteModeEnum.ForeGroundOnly) Then
                     If (m_MouseOver = True) Then
                         Dim oRectangle As Rectangle = New Rectangle(0, 0, Me.Width, Me.Height)
 
-                        e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(100, m_Thumnail.ThumbHighlightColor.R, m_Thumnail.ThumbHighlightColor.G, m_Thumnail.ThumbHighlightColor.B)), oRectangle)
+                        Using oSolidBrush As New SolidBrush(Color.FromArgb(100, m_Thumnail.ThumbHighlightColor.R, m_Thumnail.ThumbHighlightColor.G, m_Thumnail.ThumbHighlightColor.B))
+                            e.Graphics.FillRectangle(oSolidBrush, oRectangle)
+                        End Using
 
                     End If
                 ElseIf (m_Thumnail.ThumbHighLightMode = NetThumbnail.HighliteModeEnum.GlassOnly) Then
@@ -132,6 +139,7 @@ Public Class ThumbImage
                         oBrush = New Drawing2D.LinearGradientBrush(oRectangle, Color.FromArgb(180, 255, 255, 255), Color.FromArgb(80, 255, 255, 255), Drawing2D.LinearGradientMode.Vertical)
 
                         e.Graphics.FillRectangle(oBrush, oRectangle)
+                        oBrush.Dispose()
                     End If
 
                 ElseIf (m_Thumnail.ThumbHighLightMode = NetThumbnail.HighliteModeEnum.GlassAndBackGround) Then
@@ -143,6 +151,7 @@ Public Class ThumbImage
                         oBrush = New Drawing2D.LinearGradientBrush(oRectangle, Color.FromArgb(180, 255, 255, 255), Color.FromArgb(80, 255, 255, 255), Drawing2D.LinearGradientMode.Vertical)
 
                         e.Graphics.FillRectangle(oBrush, oRectangle)
+                        oBrush.Dispose()
                     End If
                 End If
 
@@ -150,7 +159,9 @@ Public Class ThumbImage
                 ' tile.
                 Dim oIMageRectangle As Rectangle = New Rectangle(0, 0, Me.Width - 2, Me.Height - 2)
 
-                e.Graphics.DrawRectangle(New Pen(m_Thumnail.ThumbBorderColor, 1.0!), oIMageRectangle)
+                Using oPen As New Pen(m_Thumnail.ThumbBorderColor, 1.0!)
+                    e.Graphics.DrawRectangle(oPen, oIMageRectangle)
+                End Using
 
             End If
 
@@ -170,13 +181,17 @@ Public Class ThumbImage
                     If (m_MouseOver = True) Then
                         Dim oRectangle As Rectangle = New Rectangle(0, 0, Me.Width, Me.Height)
 
-                        e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(100, m_Thumnail.ThumbHighlightColor.R, m_Thumnail.ThumbHighlightColor.G, m_Thumnail.ThumbHighlightColor.B)), oRectangle)
+                        Using oSolidBrush As New SolidBrush(Color.FromArgb(100, m_Thumnail.ThumbHighlightColor.R, m_Thumnail.ThumbHighlightColor.G, m_Thumnail.ThumbHighlightColor.B))
+                            e.Graphics.FillRectangle(oSolidBrush, oRectangle)
+                        End Using
                     End If
                 ElseIf (m_Thumnail.ThumbHighLightMode = NetThumbnail.HighliteModeEnum.BackGroundOnly) Then
                     If (m_MouseOver = True) Then
                         Dim oRectangle As Rectangle = New Rectangle(0, 0, Me.Width, Me.Height)
 
-                        e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(100, m_Thumnail.ThumbHighlightColor.R, m_Thumnail.ThumbHighlightColor.G, m_Thumnail.ThumbHighlightColor.B)), oRectangle)
+                        Using oSolidBrush As New SolidBrush(Color.FromArgb(100, m_Thumnail.ThumbHighlightColor.R, m_Thumnail.ThumbHighlightColor.G, m_Thumnail.ThumbHighlightColor.B))
+                            e.Graphics.FillRectangle(oSolidBrush, oRectangle)
+                        End Using
 
                     End If
                 End If

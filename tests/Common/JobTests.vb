@@ -116,27 +116,31 @@ Public Class JobTests
             Assert.Equal(3, oRemoved.Count)
             Assert.Same(oTiles(1), oRemoved(0))
             Assert.Subset(New HashSet(Of ThumbImage)(oTiles), New HashSet(Of ThumbImage)(oRemoved))
+            Assert.All(oRemoved, Sub(t) Assert.True(t.IsDisposed))
         End Using
     End Sub
 
     <Fact>
     Public Sub RemoveThumb_MovesSelectionAndIgnoresForeignTile()
         Using h As New Harness, oOther As New Harness
-            Dim t() As ThumbImage = {h.Add("0.png"), h.Add("1.png"), h.Add("2.png"), h.Add("3.png"), h.Add("4.png")}
+            Dim t() As ThumbImage = {h.Add("0.png"), h.Add("1.png"), h.Add("2.png"), h.Add("3.png"), h.Add("4.png"), h.Add("5.png")}
             Dim oForeign As ThumbImage = oOther.Add("x.png")
             Dim iRemoved As Integer = 0
             AddHandler h.Thumbnail.ImageRemoved, Sub(s, x) iRemoved += 1
 
             h.Thumbnail.RemoveThumb(oForeign)
             Assert.Equal(0, iRemoved)
-            Assert.Equal(5, h.Thumbnail.Controls.Count)
-            h.Thumbnail.RemoveThumb(t(4))   ' past the new end: the new last tile
-            Assert.Same(t(3), h.Thumbnail.SelectedThumbImage)
-            h.Thumbnail.RemoveThumb(t(1))   ' the tile now at index 1
-            Assert.Same(t(2), h.Thumbnail.SelectedThumbImage)
+            Assert.Equal(6, h.Thumbnail.Controls.Count)
             h.Thumbnail.RemoveThumb(t(0))
-            Assert.Same(t(2), h.Thumbnail.SelectedThumbImage)
-            h.Thumbnail.RemoveThumb(t(2))   ' one left: cleared
+            Assert.Same(t(1), h.Thumbnail.SelectedThumbImage)
+            h.Thumbnail.RemoveThumb(t(2))   ' the tile now at index 1
+            Assert.Same(t(3), h.Thumbnail.SelectedThumbImage)
+            h.Thumbnail.RemoveThumb(t(5))   ' past the new end: the new last tile
+            Assert.Same(t(4), h.Thumbnail.SelectedThumbImage)
+            Assert.Equal({0, 1, 2, 3}, {t(1), t(3), t(4), h.Add("6.png")}.Select(Function(x) Harness.Index(x)))
+            h.Thumbnail.RemoveThumb(t(1))
+            h.Thumbnail.RemoveThumb(t(3))
+            h.Thumbnail.RemoveThumb(t(4))   ' one left: cleared
             Assert.Null(h.Thumbnail.SelectedThumbImage)
         End Using
     End Sub
