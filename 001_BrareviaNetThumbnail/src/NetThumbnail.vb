@@ -374,9 +374,9 @@ Imports Resources2
     ''' that location.
     ''' </summary>
     Public Function FindThumbImage(ByVal FileName As String) As ThumbImage
-        For Each uNetImage As ThumbImage In Me.Controls
-            If uNetImage.ImageLocation.ToUpper = FileName.ToUpper Then
-                Return uNetImage
+        For Each oThumbImage As ThumbImage In Me.Controls
+            If oThumbImage.ImageLocation.ToUpper = FileName.ToUpper Then
+                Return oThumbImage
             End If
         Next
         Return Nothing
@@ -400,7 +400,7 @@ Imports Resources2
         If TypeOf e.Control Is ThumbImage Then
             With CType(e.Control, ThumbImage)
                 ' The new control is always last in the collection, so its index is Count - 1.
-                Dim Index As Integer = CInt(Me.Controls.Count - 1)
+                Dim Index As Integer = Me.Controls.Count - 1
                 .Index = Index
                 Me.ScrollControlIntoView(Me.Controls(Index))
             End With
@@ -424,17 +424,17 @@ Imports Resources2
 
             With CType(e.Control, ThumbImage)
                 ImageIndex = .Index
-                Dim newAuxIndex As Integer = CInt(Me.Controls.Count - 1)
+                Dim iLastIndex As Integer = Me.Controls.Count - 1
                 .Index = -1
                 ' The thumbnails after the removed one slide down a slot, so they are renumbered.
-                For iPos As Integer = ImageIndex To newAuxIndex
+                For iPos As Integer = ImageIndex To iLastIndex
                     CType(Me.Controls(iPos), ThumbImage).Index = iPos
                 Next
-                If newAuxIndex > 0 Then
-                    If (ImageIndex >= 0) AndAlso (ImageIndex <= newAuxIndex) Then
+                If iLastIndex > 0 Then
+                    If (ImageIndex >= 0) AndAlso (ImageIndex <= iLastIndex) Then
                         Me.m_SelectedThumbImage = TryCast(Me.Controls(ImageIndex), ThumbImage)
                     Else
-                        Me.m_SelectedThumbImage = TryCast(Me.Controls(newAuxIndex), ThumbImage)
+                        Me.m_SelectedThumbImage = TryCast(Me.Controls(iLastIndex), ThumbImage)
                     End If
                 Else
                     Me.m_SelectedThumbImage = Nothing
