@@ -83,7 +83,7 @@ Imports System.IO
         ' controls must be added on the thread that owns the panel.
         If Me.InvokeRequired = True Then
             Dim oMtd As New AddThumbCallback(AddressOf Me.AddFromFile)
-            Dim txt As Object = Me.Invoke(oMtd, New Object() {FileUrl})
+            Me.Invoke(oMtd, New Object() {FileUrl})
         Else
             Dim myThumbImage As New ThumbImage(Me, FileUrl)
             Me.Controls.Add(myThumbImage)
@@ -218,7 +218,7 @@ Imports System.IO
     Protected Overrides Sub OnMouseEnter(ByVal e As System.EventArgs)
         MyBase.OnMouseEnter(e)
         ' Taking focus on hover sends keyboard and mouse-wheel input to this panel.
-        Dim focusd As Boolean = Me.Focus
+        Me.Focus()
     End Sub
 
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
