@@ -11,7 +11,7 @@ Friend Class frmAbout
         Me.Close()
     End Sub
 
-    Private Sub frmTrial_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmAbout_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.LabVersion.Text = "Version : " & GetAssemblyVersion()
         ' Width and Height are outer sizes while ButOK edges are client coordinates, so the height
         ' adds the caption bar. With the designer layout and a 23-pixel caption: 252 + 20 = 272

@@ -157,10 +157,10 @@ Public Class ThumbImage
 
                 ' Width-2 and Height-2 keep the 1px border's right and bottom edges inside the
                 ' tile.
-                Dim oIMageRectangle As Rectangle = New Rectangle(0, 0, Me.Width - 2, Me.Height - 2)
+                Dim oBorderRectangle As Rectangle = New Rectangle(0, 0, Me.Width - 2, Me.Height - 2)
 
                 Using oPen As New Pen(m_Thumnail.ThumbBorderColor, 1.0!)
-                    e.Graphics.DrawRectangle(oPen, oIMageRectangle)
+                    e.Graphics.DrawRectangle(oPen, oBorderRectangle)
                 End Using
 
             End If
