@@ -4,9 +4,9 @@ Imports System.Threading
 Imports Brarevia.NetThumbnail
 
 ''' <summary>
-''' The jobs both parts carry without hidden texts, compiled into Tests001 and Tests002.
+''' What both parts do without hidden texts, compiled into Tests001 and Tests002.
 ''' </summary>
-Public Class JobTests
+Public Class NetThumbnailTests
 
     <Fact>
     Public Sub AddFromFile_AppendsSquareIndexedTileAndRaisesImageAdded()

@@ -3,7 +3,7 @@ Imports Microsoft.Win32
 Imports Brarevia.NetThumbnail
 
 ''' <summary>
-''' Jobs whose texts part 001 keeps in its hidden string table, tested on part 002 only.
+''' Behaviour whose texts part 001 keeps in its hidden string table, tested on part 002 only.
 ''' </summary>
 Public Class Part002Tests
 
